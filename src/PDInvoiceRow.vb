@@ -3052,13 +3052,13 @@ Exit_Function:
                 mData.Field(pIndex) = Value
             Else
                 If InStr(1, pIndex, ".", CompareMethod.Binary) > 0 Then
-                    mData.let_Attributes(ISAFObjectAttributeEnum.SAFPropertyBagRef, True)
+                    mData.Attributes(ISAFObjectAttributeEnum.SAFPropertyBagRef) = True
                     Dim dotPos As Integer = InStr(1, pIndex, ".", CompareMethod.Binary)
                     With CType(mData.Field(Left(pIndex, dotPos - 1)), ISAFObject)
                         .Field(Mid(pIndex, dotPos + 1)) = Value
                     End With
                 Else
-                    mData.let_Field(pIndex, Value)
+                    mData.Field(pIndex) = Value
                 End If
             End If
         End Set
@@ -3162,7 +3162,7 @@ Exit_Function:
             If IsReference(Value) AndAlso Not TypeOf Value Is String Then
                 mData.Attributes(index) = Value
             Else
-                mData.let_Attributes(index, Value)
+                mData.Attributes(index) = Value
             End If
         End Set
     End Property
