@@ -179,14 +179,14 @@ Public Class PDInvoice
         End If
 
         ' The partner may not change while a VDBalanceDoc of the old partner uses this invoice.
-        ' The edit is cancelled and the message goes into mData's error description. On insert
+        ' The edit is cancelled and the message becomes the error description. On insert
         ' OldPartnerID is 0, so only balance docs with partner 0 could match.
         If OldPartnerID <> CInt(mData.Field("IDPartner")) Then
             myObj = mSAFConnect.Parent.InitObject("SELECT A.ID FROM VDVoucherRow A INNER JOIN GDocument B ON A.IDVDVoucher = B.ID WHERE B.DocName = 'VDBalanceDoc' AND A.IDSourceDoc = " & CStr(mData.Field("ID")) & " AND B.IDPartner = " & OldPartnerID)
             If Not myObj.EOF Then
                 ISAFObject_CancelUpdate()
                 mData.Attributes(ISAFObjectAttributeEnum.SAFEditMode) = False
-                mData.Attributes(ISAFObjectAttributeEnum.SAFErrorDescription) = mSAFConnect.Parent.Translate("Err_UsedOnVDBalanceDoc", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne)
+                mErrorDescription = mSAFConnect.Parent.Translate("Err_UsedOnVDBalanceDoc", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne)
                 Return False
             End If
             myObj = Nothing
@@ -598,7 +598,7 @@ LocalError:
         On Error GoTo Finish
         ' Uses the object passed as DocObj when there is one. Otherwise it loads the invoice by
         ' the first ID in Params.
-        If IsReference(SAFServFunctions.ParamsValue(Params, "DocObj")) Then
+        If TypeOf SAFServFunctions.ParamsValue(Params, "DocObj") Is ISAFObject Then
             myDoc = SAFServFunctions.ParamsValue(Params, "DocObj")
         Else
             myDoc = mSAFConnect.Parent.InitObject(ISAFObject_SAFType, , "ID=" & CStr(SAFServFunctions.ParamsValue(Params, "ID", "1")), , SAFRecordSetType.SAFLightReadOnly)
@@ -791,6 +791,8 @@ Finish:
                 Return AfterUpdate(params)
             Case "ChangeCurrency"
                 Return ChangeCurrency(params)
+            Case "ChangeDealState"
+                Return ChangeDealState(params)
             Case "CreateBankOutgo"
                 Return CreateBankOutgo(params)
             Case "CreateBDBookingO"
