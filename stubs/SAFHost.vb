@@ -80,7 +80,6 @@ Namespace Mellaria.SAF.Host
 
         Public Shared Function FormatValue(ByVal value As Object) As String
             If TypeOf value Is ISAFObject Then Return CType(value, ISAFObject).SAFType
-            If TypeOf value Is ISAFParams Then Return "(" & FormatParams(CType(value, ISAFParams)).Trim() & ")"
             If TypeOf value Is Date Then Return CDate(value).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture)
             If value Is Nothing OrElse TypeOf value Is IConvertible Then Return Convert.ToString(value, CultureInfo.InvariantCulture)
             Return value.GetType().Name
