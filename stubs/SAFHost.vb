@@ -444,8 +444,8 @@ Namespace Mellaria.SAF.Host
         End Function
 
         ''' <summary>
-        ''' Writes the columns that the table has, with values as parameters. An insert leaves out a
-        ''' key of 0 unless keyGiven, and returns the row's key.
+        ''' Writes the columns that the table has, with values as parameters. An insert leaves the
+        ''' key to the table unless keyGiven; either way the row's key is returned.
         ''' </summary>
         Private Function Save(ByVal table As String, ByVal key As String, ByVal keyValue As Object, Optional ByVal keyGiven As Boolean = False) As Object
             Dim row = mRows(mPos)
