@@ -452,7 +452,7 @@ Namespace Mellaria.SAF.Host
             Dim columns = Db.Query("SELECT name FROM pragma_table_info(@p0)", table).
                 Select(Function(c) CStr(c("name"))).
                 Where(Function(c) row.ContainsKey(c) AndAlso (keyGiven OrElse Not c.Equals(key, StringComparison.OrdinalIgnoreCase))).ToList()
-            Dim values = columns.Select(Function(c) row(c)).ToList()
+            Dim values = columns.Select(Function(c) Stored(c, row(c))).ToList()
             If mInsert Then
                 Db.Run("INSERT INTO " & table & " (" & String.Join(", ", columns) & ") VALUES (" &
                     String.Join(", ", columns.Select(Function(c, i) "@p" & i)) & ")", values.ToArray())
@@ -462,6 +462,14 @@ Namespace Mellaria.SAF.Host
             Db.Run("UPDATE " & table & " SET " & String.Join(", ", columns.Select(Function(c, i) c & "=@p" & i)) &
                 " WHERE " & key & "=@p" & columns.Count, values.ToArray())
             Return keyValue
+        End Function
+
+        ''' <summary>The empty value (0, or "" for text) of a field defined SAFNullable is stored as NULL.</summary>
+        Private Function Stored(ByVal name As String, ByVal value As Object) As Object
+            Dim definition = mFields.Find(name)
+            If definition IsNot Nothing AndAlso definition.Attributes(ISAFFieldAttributeEnum.SAFNullable) AndAlso
+                Equals(Typed(definition.FType, value), Typed(definition.FType, Nothing)) Then Return Nothing
+            Return value
         End Function
 
         ''' <summary>SAFSQLLayer as main table (1) and its key (3) joined to a table (2) on its key (4).</summary>

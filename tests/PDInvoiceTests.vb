@@ -84,23 +84,27 @@ Public Class PDInvoiceTests
     <Fact>
     Public Sub BankAccountChangeMovesUncertifiedVoucherRowsOfTheOldAccount()
         Dim host As New TestHost
-        Assert.Equal(1, host.NewInvoice("IDBRAccount=5"))
+        ' Saved without an account, the invoice and its payment rows hold NULL there.
+        Assert.Equal(1, host.NewInvoice())
         host.Sql("INSERT INTO GDocument (ID, RefType, DocName, BookState, IsCertified) VALUES (10, 'VDVoucher', 'VDBankOut', 'OK', 0), (11, 'VDVoucher', 'VDBankOut', 'B', 0), (12, 'VDVoucher', 'VDBankOut', 'OK', 1)",
-                 "INSERT INTO VDVoucherRow (ID, IDVDVoucher, IDSourceDoc, IDBRAccount) VALUES (20, 10, 1, 5), (21, 11, 1, 5), (22, 10, 1, 7), (23, 12, 1, 5)",
+                 "INSERT INTO VDVoucherRow (ID, IDVDVoucher, IDSourceDoc, IDBRAccount) VALUES (20, 10, 1, NULL), (21, 11, 1, NULL), (22, 10, 1, 7), (23, 12, 1, NULL)",
                  "INSERT INTO BBooking (IDDoc) VALUES (10), (11), (12)")
 
         Dim invoice = host.Open("PDInvoice", 1)
         invoice.Field("IDBRAccount") = 6
         Assert.True(invoice.IsValid AndAlso invoice.Update())
 
-        Assert.Equal({CObj(6L), 6L, 7L, 5L}, host.Column("SELECT IDBRAccount FROM VDVoucherRow ORDER BY ID"))
+        Assert.Equal({CObj(6L), 6L, 7L, Nothing}, host.Column("SELECT IDBRAccount FROM VDVoucherRow ORDER BY ID"))
         Assert.Equal({CObj("SE"), "N", "OK"}, host.Column("SELECT BookState FROM GDocument WHERE ID IN (10, 11, 12) ORDER BY ID"))
         Assert.Equal({CObj(12L)}, host.Column("SELECT IDDoc FROM BBooking"))
 
-        ' No account at all is written as NULL.
+        ' No account at all is written as NULL, and another account given later moves the rows again.
         invoice.Field("IDBRAccount") = 0
         Assert.True(invoice.Update())
-        Assert.Equal({Nothing, Nothing, CObj(7L), 5L}, host.Column("SELECT IDBRAccount FROM VDVoucherRow ORDER BY ID"))
+        Assert.Equal({Nothing, Nothing, CObj(7L), Nothing}, host.Column("SELECT IDBRAccount FROM VDVoucherRow ORDER BY ID"))
+        invoice.Field("IDBRAccount") = 8
+        Assert.True(invoice.Update())
+        Assert.Equal({CObj(8L), 8L, 7L, Nothing}, host.Column("SELECT IDBRAccount FROM VDVoucherRow ORDER BY ID"))
     End Sub
 
     <Fact>
