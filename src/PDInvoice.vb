@@ -206,7 +206,12 @@ Public Class PDInvoice
         vbTab & "and V.IsCertified=0" & vbCrLf &
         vbTab & "and (D.IDBRAccount=R.IDBRAccount or (D.IDBRAccount is null and R.IDBRAccount is null))" & vbCrLf &
         vbTab & "and isnull(D.IDBRAccount,0)<>" & CStr(mData.Field("IDBRAccount")))
-        While Not myObj.EOF
+
+        'update
+        ISAFObject_Update = mData.Update()
+
+        ' The rows are moved only when the invoice was saved.
+        While ISAFObject_Update AndAlso Not myObj.EOF
             'update account on bank in/outo going
             mSAFConnect.ExecuteSQL("update VDVoucherRow set IDBRAccount=" & If(CLng(mData.Field("IDBRAccount")) = 0, "NULL", CStr(mData.Field("IDBRAccount"))) & " where ID=" & CStr(myObj.Field("ID")), SQLExecuteEnum.SQLForeignKey)
             ' A new account invalidates the voucher's booking. A voucher booked OK becomes SE, and
@@ -222,9 +227,6 @@ Public Class PDInvoice
             myObj.NextRec()
         End While
         myObj = Nothing
-
-        'update
-        ISAFObject_Update = mData.Update()
 
         'change partner
         If ISAFObject_Update And mData.IsValid And Not IsInsert AndAlso OldPartnerID <> CInt(mData.Field("IDPartner")) Then
@@ -261,9 +263,10 @@ Public Class PDInvoice
 
         'delete
         ISAFObject_Delete = mData.Delete
+        If Not ISAFObject_Delete Then Exit Function
 
-        ' From here errors are ignored. Links from PDReceiptD and CADocument to this ID are
-        ' cleared whatever mData.Delete returned.
+        ' From here errors are ignored. Links from PDReceiptD and CADocument to the deleted ID
+        ' are cleared.
         On Error Resume Next
         mSAFConnect.ExecuteSQL("UPDATE PDReceiptD SET IDPDInvoice=NULL WHERE IDPDInvoice=" & CStr(IDInvoice))
         mSAFConnect.ExecuteSQL("UPDATE CADocument SET IDPDInvoice=NULL WHERE IDPDInvoice=" & CStr(IDInvoice))
