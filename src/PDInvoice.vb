@@ -280,7 +280,7 @@ Public Class PDInvoice
     ''' GDocument_EnterDocuments.
     ''' </summary>
     Public Function AfterUpdate(ByRef Params As ISAFParams)
-        Dim mObj As ISAFCallback = Nothing
+        Dim mCB As ISAFCallback = Nothing
         Dim myDoc As ISAFObject
         Dim myDocObj As ISAFObject
         Dim IDDoc As Integer
@@ -291,7 +291,7 @@ Public Class PDInvoice
         On Error GoTo 0
 
         If Params.Exists("CallBack") Then
-            mObj = SAFServFunctions.ParamsValue(Params, "CallBack")
+            mCB = SAFServFunctions.ParamsValue(Params, "CallBack")
         End If
 
         IDDoc = SAFServFunctions.ParamsValue(Params, "ID", "1")
@@ -339,22 +339,22 @@ Public Class PDInvoice
         ' The goods-receipt question is skipped for invoices just created or made through the
         ' creation flows, and when there is no callback to ask through.
         If Not (CBool(SAFServFunctions.ParamsValue(Params, "IsCreated")) Or CBool(SAFServFunctions.ParamsValue(Params, "CreatedByPDInvoice")) Or CBool(SAFServFunctions.ParamsValue(Params, "CreatePDInvoice"))) Then
-            If Not mObj Is Nothing Then
+            If Not mCB Is Nothing Then
                 Dim rsDoc As ISAFObject
                 ' Only the first PDReceiptD that points at this invoice is considered.
                 rsDoc = mSAFConnect.Parent.InitObject("SELECT TOP 1 ID, IDGRCompany, IDPartner, IsCertified FROM PDReceiptD WHERE IDPDInvoice = " & CStr(IDDoc))
                 If Not rsDoc.EOF Then
                     ' A certified receipt is never recreated; the user is only told.
                     If CBool(rsDoc.Field("ISCertified")) = True Then
-                        mObj.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), CType(0, SAFMsgBoxStyle), "")
+                        mCB.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_NoRecreate_IsCertified", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), CType(0, SAFMsgBoxStyle), "")
                     ElseIf (CStr(mSAFConnect.GetUserOption(mSAFConnect.UserID, "PDInvoice", "AskDocRel", "")) = "") Then
-                        If (mObj.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateSDConsignmD", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), _
+                        If (mCB.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_RecreateSDConsignmD", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), _
                                          CType(260, SAFMsgBoxStyle)) = CType(7, SAFMsgBoxResult)) Then
                             ' On a decline, if the receipt's partner differs from the invoice's,
                             ' the receipt's link and the PDReceiptD to PDInvoice relation are
                             ' removed. With the same partner nothing changes.
                             If CInt(mData.Field("IDPartner")) <> CInt(rsDoc.Field("IDPartner")) Then
-                                mObj.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_GRCompanyMismatch", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), CType(0, SAFMsgBoxStyle), "")
+                                mCB.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_GRCompanyMismatch", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), CType(0, SAFMsgBoxStyle), "")
                                 mSAFConnect.ExecuteSQL("UPDATE L_PDReceiptD  SET IDPDInvoice = Null WHERE IDPDInvoice = " & CStr(IDDoc))
                                 mSAFConnect.ExecuteSQL("DELETE FROM GDocRel WHERE PrevDocName = 'PDReceiptD' AND NextDocName = 'PDInvoice' AND IDNextDoc = " & CStr(IDDoc))
                             End If
@@ -365,7 +365,7 @@ Public Class PDInvoice
                         End If
                     ElseIf (CStr(mSAFConnect.GetUserOption(mSAFConnect.UserID, "PDInvoice", "AskDocRel", "")) = "AlwaysNo") Then
                         If CInt(mData.Field("IDPartner")) <> CInt(rsDoc.Field("IDPartner")) Then
-                            mObj.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_GRCompanyMismatch", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), CType(0, SAFMsgBoxStyle), "")
+                            mCB.MsgBox(mSAFConnect.UserID, mSAFConnect.Parent.Translate("Mes_GRCompanyMismatch", SAFLanguageEnum.SAFTwo, SAFLanguageEnum.SAFOne), CType(0, SAFMsgBoxStyle), "")
                             mSAFConnect.ExecuteSQL("UPDATE L_PDReceiptD  SET IDPDInvoice = Null WHERE IDPDInvoice = " & CStr(IDDoc))
                             mSAFConnect.ExecuteSQL("DELETE FROM GDocRel WHERE PrevDocName = 'PDReceiptD' AND NextDocName = 'PDInvoice' AND IDNextDoc = " & CStr(IDDoc))
                         End If
@@ -417,27 +417,27 @@ Public Class PDInvoice
             rsVD = Nothing
         End If
 
-        Dim rsDoc1 As ISAFObject
+        Dim rsVoucher As ISAFObject
         Dim myParams As ISAFParams
         ' Vouchers linked to this invoice and left in BookState SE go one by one through
         ' GDocument_EnterDocuments, with the voucher ID and the user ID. Update sets SE when the
         ' bank account changes.
-        rsDoc1 = mSAFConnect.Parent.InitObject("select V.ID" & vbCrLf & _
+        rsVoucher = mSAFConnect.Parent.InitObject("select V.ID" & vbCrLf & _
                                                         "from VDVoucherRow R with (nolock)" & vbCrLf & _
                                                         vbTab & "inner join GDocument V with (nolock) on V.ID=R.IDVDVoucher" & vbCrLf & _
                                                         "where R.IDSourceDoc=" & CStr(IDDoc) & " and V.BookState=N'SE'")
-        While Not rsDoc1.EOF
+        While Not rsVoucher.EOF
             myParams = mSAFConnect.Parent.newISAFParams()
             SAFServFunctions.ParamsValue(myParams, "Name") = "GDocument_EnterDocuments"
-            SAFServFunctions.AddSPParams(myParams, 1, 3, 1, CInt(rsDoc1.Field("ID")), 0)
+            SAFServFunctions.AddSPParams(myParams, 1, 3, 1, CInt(rsVoucher.Field("ID")), 0)
             SAFServFunctions.AddSPParams(myParams, 2, 202, 1, "", 5)
             SAFServFunctions.AddSPParams(myParams, 3, 3, 1, mSAFConnect.UserID, 0)
             SAFServFunctions.AddSPParams(myParams, 4, 3, 2, Nothing, 0)
             mSAFConnect.Execute("ExecuteSP", myParams)
             myParams = Nothing
-            rsDoc1.NextRec()
+            rsVoucher.NextRec()
         End While
-        rsDoc1 = Nothing
+        rsVoucher = Nothing
 
         myDoc = Nothing
     End Function
