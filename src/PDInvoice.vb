@@ -143,7 +143,6 @@ Public Class PDInvoice
         Dim IsInsert As Boolean
         Dim mSQL As String
         Dim OldPartnerID As Integer
-        Dim OldAccountID As Integer
 
         With mData
             ' IsInsert is read once, before anything is written, and decides every later branch of
@@ -167,12 +166,11 @@ Public Class PDInvoice
         myParams = Nothing
         myObj = Nothing
 
-        ' The old values come from the database, because mData already holds the edited ones. On
-        ' insert both stay 0.
+        ' The old partner comes from the database, because mData already holds the edited one. On
+        ' insert it stays 0.
         If Not IsInsert Then
             myObj = mSAFConnect.Parent.InitObject("SELECT IDBRAccount, IDPartner FROM GDocument WHERE ID=" & CStr(mData.Field("ID")))
             If Not myObj.EOF Then
-                OldAccountID = CInt(myObj.Field("IDBRAccount"))
                 OldPartnerID = CInt(myObj.Field("IDPartner"))
             End If
             myObj = Nothing
