@@ -2690,7 +2690,7 @@ Finish:
         Return mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindForward) As Boolean Implements ISAFObject.Find
         Return mData.Find(vFind, direction)
     End Function
 
